@@ -48,7 +48,7 @@ Private Declare Function ApAddTxt Lib "texttopdf.dll" Alias "apAddTxt" (Byval id
 Private Declare Function ApAddLine Lib "texttopdf.dll" Alias "apAddLine" (Byval id As Integer,Byval sx As Integer,Byval sy As Integer, Byval ex as Integer,Byval ey As Integer,Byval side_width As Integer,Byval side_color As Integer) As Integer
 Private Declare Function ApAddRect Lib "texttopdf.dll" Alias "apAddRect" (Byval id As Integer,Byval sx As Integer,Byval sy As Integer, Byval ex as Integer,Byval ey As Integer,Byval side_width As Integer,Byval side_color As Integer, Byval flagFill As Integer,Byval fill_color As Integer) As Integer
 Private Declare Function ApAddInfo Lib "texttopdf.dll" Alias "apAddInfo" (Byval id As Integer,Byval Title As String, Byval Subject As String, Byval Author As String, Byval Keywords As String, Byval Creator As String) As Integer
-Private Declare Function ApSetFunction Lib "texttopdf.dll" Alias "apSetFunction" (Byval id As Integer,Byval func_code As Integer,Byval Para1 As Integer,Byval Para2 As Integer, Byval szPara3 As String, Byval szPara4 As String) As Integer
+Private Declare Function ApSetFunction Lib "texttopdf.dll" Alias "apSetFunction" (Byval id As Integer,Byval func_code As Integer,Byval Para1 As Integer,Byval Para2 As Integer, Byval szPara3 As String, <MarshalAs(UnmanagedType.LPStr)> Byval szPara4 As String) As Integer
 Private Declare Function ApGetFunction Lib "texttopdf.dll" Alias "apGetFunction" (Byval id As Integer,Byval func_code As Integer,Byval Para1 As Integer,Byval Para2 As Integer, Byval szPara3 As String, Byval szPara4 As String) As Integer
 
 Public Shared Sub Main()
