@@ -125,6 +125,7 @@ int apOpen(const char *path)
 {
 	qpdf_data q = qpdf_init();
 	qpdf_set_suppress_warnings(q, QPDF_TRUE);
+	/* Taking the error keeps qpdf_cleanup from printing it as unhandled. */
 	int bad = (qpdf_read(q, path, NULL) & QPDF_ERRORS) && qpdf_get_error(q);
 	qpdf_cleanup(&q);
 	int id = bad ? 0 : apCreate(path);
@@ -200,8 +201,9 @@ int apSetFunction(int id, int code, int para1, int para2, const char *szPara3, c
 		HPDF_SetEncryptionMode(d->pdf, para1 > 40 ? HPDF_ENCRYPT_R3 : HPDF_ENCRYPT_R2, para1 / 8);
 		return 0;
 	case 106: { /* Font: 1 by the name in szPara3, 200 to 213 the standard 14; para2 the size */
-		const char *name = para1 >= 200 && para1 <= 213 ? std14[para1 - 200]
-			: para1 == 1 && szPara3 && strcmp(szPara3, "Arial") == 0 ? "Helvetica" : para1 == 1 ? szPara3 : NULL;
+		const char *name = para1 >= 200 && para1 <= 213 ? std14[para1 - 200] : para1 == 1 ? szPara3 : NULL;
+		if (name && strcmp(name, "Arial") == 0)
+			name = "Helvetica";
 		HPDF_Font font = name ? HPDF_GetFont(d->pdf, name, NULL) : NULL;
 		if (!font)
 			return -1;
