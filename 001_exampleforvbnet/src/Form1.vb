@@ -157,9 +157,6 @@ Private Sub Append()
 
 Private Sub Composition()
 
-	dim len As Integer
-	dim LF as Integer
-
 	Dim id As Integer
      id=ApCreate( "Composition.pdf")
 
@@ -188,14 +185,11 @@ Private Sub Composition()
 		ret= ApSetFunction(id,Ap_Set_BookMark,0,0,"bookmark two",0)
 		ret= ApSetFunction(id,Ap_Set_Font,203,32,0,0)
 
-		len=400
-		LF=200
-
 		' Text is laid into a 400 by 200 box placed at (100, 100). The flags add to 1 + 16 =
 		' 17, centred with word wrapping.
-		ret= ApAddText(id,100,100,len,LF,text,RGB(0,0,255),RGB(255,0,255),Ap_DT_CENTER+Ap_DT_WORDBREAK)
+		ret= ApAddText(id,100,100,400,200,text,RGB(0,0,255),RGB(255,0,255),Ap_DT_CENTER+Ap_DT_WORDBREAK)
 		ret= ApSetFunction(id,Ap_Set_NewOrClosePage,0,0,0,0)
-		ret= ApSetFunction(id,Ap_Set_NewOrClosePage,0+4,4,0,0)
+		ret= ApSetFunction(id,Ap_Set_NewOrClosePage,4,4,0,0)
 
 		ret= ApSetFunction(id,Ap_Set_BookMark,0,0,"bookmark three",0)
 

@@ -133,7 +133,6 @@ namespace dlltest
 		void Composition()
 		{
 			int PdfId;
-			int left, top;
 			string szText = "this is a sample! this is a sample! this is a sample! this is a sample!";
 
 			string filename = "Composition.pdf";//The File's Full Path
@@ -167,11 +166,8 @@ namespace dlltest
 				ApSetFunction(PdfId, Ap_Set_NewOrClosePage, 2, 2, "0", "0");
 				ApSetFunction(PdfId, Ap_Set_BookMark, 0, 0, "bookmark two", "0");
 				ApSetFunction(PdfId, Ap_Set_Font, 203, 32, "0", "0");
-				left = 400;
-				top = 200;
-				// The text goes into a box whose corners are (100,100) and (400,200), held in left
-				// and top.
-				ApAddText(PdfId, 100, 100, left, top, szText, RGB(0,0,255), RGB(255, 0, 255), 17);
+				// The text goes into a 400 by 200 box at (100,100).
+				ApAddText(PdfId, 100, 100, 400, 200, szText, RGB(0,0,255), RGB(255, 0, 255), 17);
 				ApSetFunction(PdfId, Ap_Set_NewOrClosePage, 0, 0, "0", "0");
 
 				ApSetFunction(PdfId, Ap_Set_NewOrClosePage, 4, 4, "0", "0");
