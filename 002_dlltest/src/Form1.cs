@@ -145,10 +145,10 @@ namespace dlltest
 				ApAddInfo(PdfId, "Title", "Subject", "Author", "Keywords", "Creator");
 
 				//Security Setting.
-				ApSetFunction(PdfId, Ap_Set_Encrypt, 128, 7, "owner", null);
-
 				// The encryption call is placed directly after ApAddInfo and before any page is
 				// started, in line with the rule given in Security().
+				ApSetFunction(PdfId, Ap_Set_Encrypt, 128, 7, "owner", null);
+
 				ApSetFunction(PdfId, Ap_Set_ViewerPreferences, 4, 0, "0", "0");
 
 				// Page Preferences
@@ -222,7 +222,7 @@ namespace dlltest
 			this.button1.Text = "button1";
 			this.button1.Click += new System.EventHandler(this.button1_Click);
 			// 
-			// AutoScaleBaseSize
+			// Form1
 			//
 			this.AutoScaleBaseSize = new System.Drawing.Size(6, 14);
 			this.ClientSize = new System.Drawing.Size(292, 273);
